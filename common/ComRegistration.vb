@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 
@@ -20,7 +21,7 @@ Friend Module ComRegistration
         Using key As RegistryKey = Registry.ClassesRoot.CreateSubKey(ClassKey(t))
             key.CreateSubKey("Control").Close()
             key.CreateSubKey("MiscStatus").SetValue("", MiscStatus)
-            key.CreateSubKey("TypeLib").SetValue("", Marshal.GetTypeLibGuidForAssembly(t.Assembly).ToString("B"))
+            key.CreateSubKey("TypeLib").SetValue("", New Guid(t.Assembly.GetCustomAttribute(Of GuidAttribute)().Value).ToString("B"))
             key.CreateSubKey("Version").SetValue("", version.Major & "." & version.Minor)
         End Using
     End Sub

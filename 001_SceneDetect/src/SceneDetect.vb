@@ -515,12 +515,12 @@ Partial Public Class SceneDetect
 
         If e.Data.Contains("black_start") Then
             ' The part after the first "]" is expected to hold black_start, black_end and
-            ' black_duration in that order. The first and third fields give the start and end
+            ' black_duration in that order. The first and second fields give the start and end
             ' times.
             Dim sData As String() = e.Data.Split(New Char() {"]"c}, StringSplitOptions.RemoveEmptyEntries)
             Dim sContents As String() = sData(1).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             Dim sTimeStart As String() = sContents(0).Split(New Char() {":"c}, StringSplitOptions.RemoveEmptyEntries)
-            Dim sTimeEnd As String() = sContents(2).Split(New Char() {":"c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim sTimeEnd As String() = sContents(1).Split(New Char() {":"c}, StringSplitOptions.RemoveEmptyEntries)
             ' At 25 fps, black_start:10.04 and black_end:14 give frames 251 and 350. sbMediaTime
             ' gets "10.04 14" and sbFrames gets "251 350".
             Dim frameStart As Integer = Convert.ToSingle(sTimeStart(1), CultureInfo.InvariantCulture) * frameRate
@@ -586,7 +586,7 @@ Partial Public Class SceneDetect
                 End Using
 
                 Me.Invoke(Sub()
-                              RaiseEvent BlackDetectFinished(False, sbFrames.ToString.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries), sbMediaTime.ToString.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries))
+                              RaiseEvent BlackDetectFinished(False, sbFrames.ToString.Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries), sbMediaTime.ToString.Split(New String() {Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
                           End Sub)
 
             Else
