@@ -190,6 +190,8 @@ Partial Public Class InteropCopyThings
 
             ToolStripMain.Renderer = New clsMyToolStripRenderer()
             DirectCast(ToolStripMain.Renderer, ToolStripProfessionalRenderer).RoundedEdges = False
+            ' Keeps the find box at its designed width of 100 where the toolbar sizes it by its text.
+            txtFind.TextBox.MinimumSize = New Size(100, 0)
 
             Application.EnableVisualStyles()
 
@@ -350,6 +352,12 @@ Partial Public Class InteropCopyThings
             If txtFind.Text.Length > 0 Then
                 Find(txtFind.Text)
             End If
+        End If
+    End Sub
+
+    Private Sub btnFind_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnFind.Click
+        If txtFind.Text.Length > 0 Then
+            Find(txtFind.Text)
         End If
     End Sub
 
