@@ -5,14 +5,28 @@ Imports System.Reflection
 ''' </summary>
 Friend Module ActiveXControlHelpers
 
+    ' The system colours by their Windows index (COLOR_SCROLLBAR is 0); index 25 is unused.
+    Private ReadOnly SystemColorByIndex() As KnownColor = {
+        KnownColor.ScrollBar, KnownColor.Desktop, KnownColor.ActiveCaption, KnownColor.InactiveCaption, KnownColor.Menu,
+        KnownColor.Window, KnownColor.WindowFrame, KnownColor.MenuText, KnownColor.WindowText, KnownColor.ActiveCaptionText,
+        KnownColor.ActiveBorder, KnownColor.InactiveBorder, KnownColor.AppWorkspace, KnownColor.Highlight, KnownColor.HighlightText,
+        KnownColor.Control, KnownColor.ControlDark, KnownColor.GrayText, KnownColor.ControlText, KnownColor.InactiveCaptionText,
+        KnownColor.ControlLightLight, KnownColor.ControlDarkDark, KnownColor.ControlLight, KnownColor.InfoText, KnownColor.Info,
+        0, KnownColor.HotTrack, KnownColor.GradientActiveCaption, KnownColor.GradientInactiveCaption, KnownColor.MenuHighlight,
+        KnownColor.MenuBar}
+
     ''' <summary>
     ''' An OLE colour is &amp;H00BBGGRR, or &amp;H800000nn for system colour nn.
     ''' </summary>
     Friend Function GetOleColorFromColor(ByVal inColor As Color) As Integer
+        Dim index As Integer = Array.IndexOf(SystemColorByIndex, inColor.ToKnownColor())
+        If inColor.IsSystemColor AndAlso index >= 0 Then Return &H80000000 Or index
         Return ColorTranslator.ToOle(inColor)
     End Function
 
     Friend Function GetColorFromOleColor(ByVal oleColor As Integer) As Color
+        Dim index As Integer = oleColor And &HFF
+        If (oleColor And &HFF000000) = &H80000000 AndAlso index < SystemColorByIndex.Length Then Return Color.FromKnownColor(SystemColorByIndex(index))
         Return ColorTranslator.FromOle(oleColor)
     End Function
 

@@ -69,10 +69,10 @@ Friend Module SpotFiles
     ''' Writes a .sptx (version 7, UTF-16 text) or, with charset given, an .spt whose text is stored
     ''' in that charset's code page. count, when given, replaces the real subtitle count in the header.
     ''' </summary>
-    Friend Function Write(ByVal fileName As String, ByVal entries As Entry(), Optional ByVal codePage As Integer = -1, Optional ByVal charset As Integer = 0, Optional ByVal count As Integer = -1, Optional ByVal frameRate As Integer = 25, Optional ByVal dropFrame As Boolean = False) As String
+    Friend Function Write(ByVal fileName As String, ByVal entries As Entry(), Optional ByVal codePage As Integer = -1, Optional ByVal charset As Integer = 0, Optional ByVal count As Integer = -1, Optional ByVal frameRate As Integer = 25, Optional ByVal dropFrame As Boolean = False, Optional ByVal version As Integer = 7) As String
         Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), fileName)
         IO.File.Delete(path)
-        Dim h As New Header With {.VersionNumber = 7, .FileCharSet = charset, .FrameRate = frameRate, .DropFrame = dropFrame,
+        Dim h As New Header With {.VersionNumber = version, .FileCharSet = charset, .FrameRate = frameRate, .DropFrame = dropFrame,
                                   .TotalSubtitles = If(count < 0, entries.Length, count), .Reserved = ""}
         h.HeaderLen = Len(h)
         Dim f As Integer = FreeFile()
