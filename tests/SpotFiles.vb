@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Writes Spot files in the layout the control reads: a header, then one record a subtitle, written
-''' with FilePut as the structures below lay them out.
+''' with FilePut of the control's own record structures.
 ''' </summary>
 Friend Module SpotFiles
 
@@ -14,34 +14,6 @@ Friend Module SpotFiles
         Dim TotalSubtitles As Integer
         Dim LastEditedTitle As Integer
         <VBFixedString(128)> Dim Reserved As String
-    End Structure
-
-    Private Structure Record
-        <VBFixedString(8)> Dim InCue As String
-        <VBFixedString(8)> Dim OutCue As String
-        Dim Align As Integer
-        Dim Italics As Integer
-        Dim Outline As Integer
-        Dim Row As Integer
-        Dim XOffset As Integer
-        Dim SubtitleLen As Integer
-        Dim CommentsLen As Integer
-        Dim Colour As Double
-    End Structure
-
-    Private Structure UnicodeRecord
-        <VBFixedString(8)> Dim InCue As String
-        <VBFixedString(8)> Dim OutCue As String
-        Dim Align As Integer
-        Dim Italics As Integer
-        Dim Outline As Integer
-        Dim Row As Integer
-        Dim XOffset As Integer
-        Dim SubtitleLen As Integer
-        Dim SubtitleBytes() As Byte
-        Dim CommentsLen As Integer
-        Dim CommentBytes() As Byte
-        Dim Colour As Double
     End Structure
 
     ''' <summary>
@@ -80,7 +52,7 @@ Friend Module SpotFiles
         FilePut(f, h)
         For Each e As Entry In entries
             If codePage < 0 Then
-                Dim r As New UnicodeRecord With {.InCue = e.InCue, .OutCue = e.OutCue, .Align = e.Align, .Italics = e.Italics, .Outline = e.Outline, .Row = e.Row, .Colour = e.Colour,
+                Dim r As New InteropTest.files.SPOTXSUBTITLE With {.InCue = e.InCue, .OutCue = e.OutCue, .Align = e.Align, .Italics = e.Italics, .Outline = e.Outline, .Row = e.Row, .Colour = e.Colour,
                                                  .SubtitleBytes = Text.Encoding.Unicode.GetBytes(e.Text), .CommentBytes = Text.Encoding.Unicode.GetBytes(e.Comments)}
                 r.SubtitleLen = r.SubtitleBytes.Length
                 r.CommentsLen = r.CommentBytes.Length
@@ -88,7 +60,7 @@ Friend Module SpotFiles
             Else
                 Dim textBytes() As Byte = Text.Encoding.GetEncoding(codePage).GetBytes(e.Text)
                 Dim commentBytes() As Byte = Text.Encoding.GetEncoding(codePage).GetBytes(e.Comments)
-                FilePut(f, New Record With {.InCue = e.InCue, .OutCue = e.OutCue, .Align = e.Align, .Italics = e.Italics, .Outline = e.Outline, .Row = e.Row, .Colour = e.Colour,
+                FilePut(f, New InteropTest.files.SPOTSUBTITLE With {.InCue = e.InCue, .OutCue = e.OutCue, .Align = e.Align, .Italics = e.Italics, .Outline = e.Outline, .Row = e.Row, .Colour = e.Colour,
                                             .SubtitleLen = textBytes.Length, .CommentsLen = commentBytes.Length})
                 For Each b As Byte In textBytes.Concat(commentBytes)
                     FilePut(f, b)
