@@ -42,6 +42,7 @@ Public Class HostTests
     <Fact>
     Public Sub OleColoursRoundTripThroughTheColourProperties()
         For Each control As Object In BothControls()
+            ShowOnForm(control)
             control.BackgroundColor = &HFF
             Assert.Equal(Color.FromArgb(255, 0, 0).ToArgb(), control.BackColor.ToArgb())
             Assert.Equal(&HFF, control.BackgroundColor)
@@ -53,7 +54,7 @@ Public Class HostTests
             control.BackgroundColor = &H8000000F
             Assert.Equal(SystemColors.Control, control.BackColor)
             Assert.Equal(&H8000000F, control.BackgroundColor)
-            control.Dispose()
+            control.FindForm().Dispose()
         Next
     End Sub
 
