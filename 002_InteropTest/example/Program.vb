@@ -59,10 +59,15 @@ Module Program
                                End Sub)
     End Sub
 
-    Private Sub OnItemSelectionChanged(ByVal newIndex As Integer) Handles copyThings.ItemSelectionChanged
+    ' What the host reads of the selection.
+    Private Function Selection() As String
         Dim total As Integer
         Dim selected() As Integer = copyThings.GetSelectedSubtitleListNumbers(total)
-        Print("ItemSelectionChanged", newIndex, "selected " & total & ": " & If(selected Is Nothing, "", String.Join(" ", selected)))
+        Return "selected " & total & ": " & If(selected Is Nothing, "", String.Join(" ", selected))
+    End Function
+
+    Private Sub OnItemSelectionChanged(ByVal newIndex As Integer) Handles copyThings.ItemSelectionChanged
+        Print("ItemSelectionChanged", newIndex, Selection())
     End Sub
 
     Private Sub OnCtrlLKeyPress() Handles copyThings.CtrlLKeyPress
@@ -74,9 +79,7 @@ Module Program
     End Sub
 
     Private Sub OnInsertSelectedSubtitles() Handles copyThings.InsertSelectedSubtitles
-        Dim total As Integer
-        Dim selected() As Integer = copyThings.GetSelectedSubtitleListNumbers(total)
-        Print("InsertSelectedSubtitles", "selected " & total & ": " & If(selected Is Nothing, "", String.Join(" ", selected)))
+        Print("InsertSelectedSubtitles", Selection())
     End Sub
 
     Private Sub OnCopySelectedSubtitles() Handles copyThings.CopySelectedSubtitles
