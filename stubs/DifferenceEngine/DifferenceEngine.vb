@@ -77,15 +77,13 @@ Public Class DiffEngine
         Dim n As Integer = source.Count
         Dim m As Integer = destination.Count
 
+        Dim same = Function(i As Integer, j As Integer) i < n AndAlso j < m AndAlso source.GetByIndex(i).Line = destination.GetByIndex(j).Line
+
         ' common(i, j) is the length of the longest common subsequence of source(i..) and destination(j..).
         Dim common(n, m) As Integer
         For i As Integer = n - 1 To 0 Step -1
             For j As Integer = m - 1 To 0 Step -1
-                If source.GetByIndex(i).Line = destination.GetByIndex(j).Line Then
-                    common(i, j) = common(i + 1, j + 1) + 1
-                Else
-                    common(i, j) = Math.Max(common(i + 1, j), common(i, j + 1))
-                End If
+                common(i, j) = If(same(i, j), common(i + 1, j + 1) + 1, Math.Max(common(i + 1, j), common(i, j + 1)))
             Next
         Next
 
@@ -93,25 +91,24 @@ Public Class DiffEngine
         Dim s As Integer = 0
         Dim d As Integer = 0
         While s < n OrElse d < m
-            If s < n AndAlso d < m AndAlso source.GetByIndex(s).Line = destination.GetByIndex(d).Line Then
-                Dim start As Integer = s
-                While s < n AndAlso d + (s - start) < m AndAlso source.GetByIndex(s).Line = destination.GetByIndex(d + (s - start)).Line
+            Dim startSource As Integer = s
+            Dim startDest As Integer = d
+            If same(s, d) Then
+                While same(s, d)
                     s += 1
+                    d += 1
                 End While
-                m_report.Add(New DiffResultSpan(DiffResultSpanStatus.NoChange, start, d, s - start))
-                d += s - start
+                m_report.Add(New DiffResultSpan(DiffResultSpanStatus.NoChange, startSource, startDest, s - startSource))
             Else
                 ' Walk the lines outside the common subsequence up to the next match.
-                Dim gapSource As Integer = s
-                Dim gapDest As Integer = d
-                While (s < n OrElse d < m) AndAlso Not (s < n AndAlso d < m AndAlso source.GetByIndex(s).Line = destination.GetByIndex(d).Line)
+                While (s < n OrElse d < m) AndAlso Not same(s, d)
                     If d >= m OrElse (s < n AndAlso common(s + 1, d) >= common(s, d + 1)) Then
                         s += 1
                     Else
                         d += 1
                     End If
                 End While
-                AddGap(gapSource, s - gapSource, gapDest, d - gapDest)
+                AddGap(startSource, s - startSource, startDest, d - startDest)
             End If
         End While
 
