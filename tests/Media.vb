@@ -7,9 +7,10 @@ Friend Module Media
 
     ''' <summary>
     ''' 25 fps: red 2 s, blue 2 s, black 1 s, green 2 s (cuts at frames 50, 100 and 125; black from
-    ''' 4 s to 5 s), with a 1000 Hz tone.
+    ''' 4 s to 5 s), with a 1000 Hz tone. MPEG-4 Part 2 rather than H.264, whose decoder threads
+    ''' write debug lines into the middle of the select filter's lines.
     ''' </summary>
-    Friend ReadOnly Property Cuts As String = Make("cuts.mp4", "-f lavfi -i color=c=red:s=160x120:r=25:d=2 -f lavfi -i color=c=blue:s=160x120:r=25:d=2 -f lavfi -i color=c=black:s=160x120:r=25:d=1 -f lavfi -i color=c=green:s=160x120:r=25:d=2 -f lavfi -i sine=frequency=1000:duration=7 -filter_complex ""[0][1][2][3]concat=n=4:v=1:a=0[v]"" -map ""[v]"" -map 4 -pix_fmt yuv420p")
+    Friend ReadOnly Property Cuts As String = Make("cuts.mkv", "-f lavfi -i color=c=red:s=160x120:r=25:d=2 -f lavfi -i color=c=blue:s=160x120:r=25:d=2 -f lavfi -i color=c=black:s=160x120:r=25:d=1 -f lavfi -i color=c=green:s=160x120:r=25:d=2 -f lavfi -i sine=frequency=1000:duration=7 -filter_complex ""[0][1][2][3]concat=n=4:v=1:a=0[v]"" -map ""[v]"" -map 4 -pix_fmt yuv420p -c:v mpeg4 -c:a pcm_s16le")
 
     Friend ReadOnly Property NoBlack As String = Make("noblack.mp4", "-f lavfi -i color=c=red:s=160x120:r=25:d=2 -pix_fmt yuv420p")
 
