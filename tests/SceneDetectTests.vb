@@ -55,8 +55,10 @@ Public Class SceneDetectTests
 
     <Fact>
     Public Sub ClickingTheLabelCancelsSceneDetection()
+        Extract(3000, 1000, False, 1, False)
         detector.StartDetection(LongCuts, 15000, "0.2")
         Assert.True(WaitFor(Function() detector.Label1.Text.StartsWith("Found cut")))
+        Assert.True(detector.Label1.Visible)
         Assert.Matches("^Found cut at frame \d+ \(click to cancel\)$", detector.Label1.Text)
         Assert.True(detector.pBar.Value > 0)
 
@@ -119,6 +121,19 @@ Public Class SceneDetectTests
         Dim progress = events.Where(Function(e) e.StartsWith("CreateAudioFileLogReceived")).ToArray()
         Assert.StartsWith("CreateAudioFileLogReceived (first pass) ", progress.First())
         Assert.StartsWith("CreateAudioFileLogReceived (second pass) ", progress.Last())
+
+        ' A new request while the second pass runs starts again with its first pass.
+        Dim restarted As Boolean = False
+        AddHandler detector.CreateAudioFileLogReceived, Sub(d)
+                                                            If restarted OrElse Not d.StartsWith("(second pass)") Then Return
+                                                            restarted = True
+                                                            events.Clear()
+                                                            detector.CreateAudioFile(Cuts, 3000, 1000, False, 1)
+                                                        End Sub
+        events.Clear()
+        detector.CreateAudioFile(Cuts, 3000, 1000, True, 1)
+        Assert.Equal(Path.GetTempPath & "output2.wav", Finished("CreateAudioFileFinished"))
+        Assert.StartsWith("(first pass) ", Me.Progress())
     End Sub
 
     Private Function Extract(ByVal lowPass As Integer, ByVal highPass As Integer, ByVal bandReject As Boolean, ByVal format As Integer, ByVal twoPass As Boolean, Optional ByVal noFrequencyChange As Boolean = False) As String
@@ -149,8 +164,10 @@ Public Class SceneDetectTests
 
         Dim passed As Double = loudness(Extract(4000, 500, False, 1, False))
         Dim rejected As Double = loudness(Extract(4000, 2000, True, 1, False))
+        Dim unchanged As Double = loudness(Extract(4000, 2000, True, 1, False, True))
 
         Assert.True(rejected < passed / 10, rejected & " against " & passed)
+        Assert.True(unchanged > rejected * 10, unchanged & " against " & rejected)
     End Sub
 
     <Fact>

@@ -300,6 +300,7 @@ Partial Public Class SceneDetect
         pBar.Maximum = frames
         pBar.Value = 0
         pBar.Visible = True
+        Label1.Visible = True
 
         ' Assigning a new converter to a WithEvents field detaches the handler from the old one.
         ' Log lines still coming from a stopped run then no longer reach the cut lists.
@@ -474,6 +475,7 @@ Partial Public Class SceneDetect
         pBar.Value = 0
         pBar.Maximum = videoLengthFrames
         pBar.Visible = True
+        Label1.Visible = True
 
         If ffMpegBlackDetect IsNot Nothing Then
             ffMpegBlackDetect.Stop()
@@ -710,7 +712,7 @@ Partial Public Class SceneDetect
     Private m_extractFormat As Integer
     ''' <summary>
     ''' Tracks which pass of a two-pass run comes next. The log handler sets it False after the
-    ''' first pass and back to True after the second.
+    ''' first pass and back to True after the second; CreateAudioFile sets it True for new input.
     ''' </summary>
     Private m_firstRun As Boolean = True
     Private m_TwoPassRun As Boolean = True
@@ -723,9 +725,12 @@ Partial Public Class SceneDetect
 
         pBar.Visible = False
         ' During audio extraction, progress reaches the host only through events, and the label
-        ' and bar stay hidden.
+        ' and bar stay hidden until a detection shows them again.
         Label1.Visible = False
 
+        ' Only the second pass reads the first pass's output; any other file starts a new run with
+        ' its first pass, also after a second pass that did not finish.
+        If filename <> m_outputWaveFile Then m_firstRun = True
         m_lowPass = lowPass
         m_highPass = highPass
         m_bandReject = bandReject
@@ -822,7 +827,8 @@ Partial Public Class SceneDetect
             ' 1 pass
             cmd = "-i """ & m_inputVideoFile & """ -vn -af ""highpass=f=" & m_highPass.ToString & ", lowpass=f=" & m_lowPass.ToString & outputOptions & """" & outputCodec & """" & m_outputWaveFile & """"
         ElseIf (m_noFrequencyChange) Then
-            cmd = "-i """ & m_inputVideoFile & """ -vn -af ""highpass=f=" & m_highPass.ToString & ", lowpass=f=" & m_lowPass.ToString & outputOptions & """" & outputCodec & """" & m_outputWaveFile & """"
+            ' The audio is extracted unchanged, without the filters.
+            cmd = "-i """ & m_inputVideoFile & """ -vn" & outputCodec & """" & m_outputWaveFile & """"
         End If
 
         ' In one pass the old output is removed here. For two passes, CreateAudioFile has already
