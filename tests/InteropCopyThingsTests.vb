@@ -113,6 +113,18 @@ Public Class InteropCopyThingsTests
         Assert.Equal({3}, Selected())
         Assert.Equal(1, AnsweringMessageBoxes(DialogResult.Yes, Sub() control.btnFind.PerformClick()))
         Assert.Equal({0}, Selected())
+
+        ' After a text diff has put a placeholder row first, the subtitle's own row is selected.
+        control.ClearSourceLV()
+        control.AddItem({"1", "09:00:00:00", "09:00:01:00", "Host first", "Centre", "No", "None", "1"})
+        For i As Integer = 0 To 3
+            control.AddItem(Row(control.lvCompare, i))
+        Next
+        control.DiffCalc()
+        control.txtFind.Text = "third"
+        control.btnFind.PerformClick()
+        Assert.Equal({3}, Selected())
+        Assert.Equal("3", control.lvCompare.Items(3).Text)
     End Sub
 
     <Fact>
@@ -203,6 +215,10 @@ Public Class InteropCopyThingsTests
         Assert.Equal(Color.FromArgb(255, 145, 145), control.lvCompare.Items(1).BackColor)
         Assert.Equal(Color.FromArgb(142, 238, 142), control.lvSource.Items(4).BackColor)
         Assert.EndsWith("2 subtitles different", control.LabelInfo.Text)
+
+        control.ClearCompareLV()
+        control.DiffCalc()
+        Assert.EndsWith("5 subtitles different", control.LabelInfo.Text)
     End Sub
 
     <Fact>
@@ -300,6 +316,49 @@ Public Class InteropCopyThingsTests
         Assert.Equal("Καλημέρα", control.SubtitleText(0))
         Assert.Equal("<Ένα>" & vbCrLf & "<δύο>", control.SubtitleText(1))
         Assert.Equal({"2", "10:00:03:00", "10:00:04:12", "<Ένα>/<δύο>", "Centre", "Full", "None", "0"}, Row(control.lvCompare, 1))
+    End Sub
+
+    ''' <summary>
+    ''' One 128-byte EBU text block: subtitle number, extension block number, in 10:00:01:00, out
+    ''' 10:00:02:00, centred, then the text padded with 0x8F.
+    ''' </summary>
+    Private Shared Function EbuBlock(ByVal number As Short, ByVal extension As Byte, ByVal text() As Byte) As Byte()
+        Dim block() As Byte = Enumerable.Repeat(CByte(&H8F), 128).ToArray()
+        Array.Clear(block, 0, 16)
+        BitConverter.GetBytes(number).CopyTo(block, 1)
+        block(3) = extension
+        block(5) = 10 : block(7) = 1 : block(9) = 10 : block(11) = 2 : block(14) = 2
+        text.CopyTo(block, 16)
+        Return block
+    End Function
+
+    <Fact>
+    Public Sub AnEbuFileIsReadBlockByBlockAfterItsHeader()
+        Dim header() As Byte = Enumerable.Repeat(CByte(32), 1024).ToArray()
+        Text.Encoding.ASCII.GetBytes("01").CopyTo(header, 12)
+        Text.Encoding.ASCII.GetBytes("00002").CopyTo(header, 243)
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "cyrillic.stl")
+        IO.File.WriteAllBytes(path, header.Concat(EbuBlock(1, 0, Text.Encoding.ASCII.GetBytes("Hello "))).Concat(EbuBlock(1, &HFF, Text.Encoding.ASCII.GetBytes("world"))).Concat(EbuBlock(2, &HFF, {&HDF})).ToArray())
+
+        files.FileImportEBUFile(path)
+
+        Assert.Equal({"Hello world", "п"}, files.m_Subtitle.Select(Function(s) s.Text))
+        Assert.Equal("10:00:01:00", files.m_Subtitle(1).TimeIn)
+        Assert.Equal("10:00:02:00", files.m_Subtitle(1).TimeOut)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteWordTakesTheSpacesOrTheLineBreakAfterTheWord()
+        Using box As New TextBox With {.Multiline = True, .Text = "one two  "}
+            box.SelectionStart = 4
+            Utils.DeleteWord(box, 4)
+            Assert.Equal("one ", box.Text)
+
+            box.Text = "one two" & vbCrLf & "three"
+            box.SelectionStart = 4
+            Utils.DeleteWord(box, 4)
+            Assert.Equal("one three", box.Text)
+        End Using
     End Sub
 
 End Class

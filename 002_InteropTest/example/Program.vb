@@ -48,15 +48,11 @@ Module Program
 
     Private Sub OnNewFileOpened() Handles copyThings.NewFileOpened
         Print("NewFileOpened")
-        ' The control sets fileName and totalSubtitles just after this event, so read them once it
-        ' has returned.
-        copyThings.BeginInvoke(Sub()
-                                   Print("fileName", copyThings.fileName, "totalSubtitles " & copyThings.totalSubtitles, "frameRate " & copyThings.frameRate, "dropFrame " & copyThings.dropFrame)
-                                   For i As Integer = 0 To copyThings.totalSubtitles - 1
-                                       Dim s As InteropTest.Subtitle = copyThings.SubHolder(i)
-                                       Print("subtitle " & i, s.TimeIn, s.TimeOut, s.Text.Replace(vbCrLf, "/"), s.Alignment, s.Row, s.Italic, s.Outline, s.Colour, s.Comments)
-                                   Next
-                               End Sub)
+        Print("fileName", copyThings.fileName, "totalSubtitles " & copyThings.totalSubtitles, "frameRate " & copyThings.frameRate, "dropFrame " & copyThings.dropFrame)
+        For i As Integer = 0 To copyThings.totalSubtitles - 1
+            Dim s As InteropTest.Subtitle = copyThings.SubHolder(i)
+            Print("subtitle " & i, s.TimeIn, s.TimeOut, s.Text.Replace(vbCrLf, "/"), s.Alignment, s.Row, s.Italic, s.Outline, s.Colour, s.Comments)
+        Next
     End Sub
 
     ' What the host reads of the selection.

@@ -287,16 +287,16 @@ Partial Public Class InteropCopyThings
     ''' GetCharsetTextFromUnicode runs the same two steps the other way round.
     ''' </summary>
     Private Function GetUnicodeTextFromCharset(ByVal text As String) As String
-        Dim charSet As Encoding = Encoding.GetEncoding(CHARSET_WESTERN)
+        Dim charSet As Encoding = Encoding.GetEncoding(CharsetToCodepage(CHARSET_WESTERN))
         Dim bytes() As Byte = charSet.GetBytes(text)
-        charSet = Encoding.GetEncoding(m_encoding)
+        charSet = Encoding.GetEncoding(CharsetToCodepage(m_encoding))
         Return charSet.GetString(bytes)
     End Function
 
     Private Function GetCharsetTextFromUnicode(ByVal text As String) As String
-        Dim charSet As Encoding = Encoding.GetEncoding(m_encoding)
+        Dim charSet As Encoding = Encoding.GetEncoding(CharsetToCodepage(m_encoding))
         Dim bytes() As Byte = charSet.GetBytes(text)
-        charSet = Encoding.GetEncoding(CHARSET_WESTERN)
+        charSet = Encoding.GetEncoding(CharsetToCodepage(CHARSET_WESTERN))
         Return charSet.GetString(bytes)
     End Function
 
@@ -373,14 +373,16 @@ Partial Public Class InteropCopyThings
         SelectNone()
         For i As Integer = currentSearchIndex + 1 To files.m_Subtitle.Length - 1
             Dim foundPos As Integer = InStr(files.m_Subtitle(i).Text, strFind, Microsoft.VisualBasic.CompareMethod.Text)
-            If foundPos > 0 Then
+            ' Subtitle i is the row whose Nr is i + 1. After a text diff or the differences filter
+            ' that is no longer row i, and a filtered-out subtitle has no row and is passed over.
+            Dim item As ListViewItem = If(foundPos > 0, lvCompare.Items.Cast(Of ListViewItem).FirstOrDefault(Function(r) r.Text = CStr(i + 1)), Nothing)
+            If item IsNot Nothing Then
                 files.SubNr = i
 
                 currentSearchIndex = i
-                ' Assumes row i of lvCompare is subtitle i, as AddSubtitlesToListView lays it out.
-                lvCompare.Items(i).Focused = True
-                lvCompare.Items(i).Selected = True
-                lvCompare.Items(i).EnsureVisible()
+                item.Focused = True
+                item.Selected = True
+                item.EnsureVisible()
                 txtFind.Focus()
                 Exit Sub
             End If
@@ -582,14 +584,13 @@ Partial Public Class InteropCopyThings
             files.SubNr = 0
             Me.LabelTotalSubtitles.Text = ""
             EnableButtonsAfterOpen()
-            ' NewFileOpened is raised before m_TotalSubtitles and m_fileName are updated. Handlers
-            ' reading fileName or totalSubtitles still see the previous file.
             AddSubtitlesToListView()
-            RaiseEvent NewFileOpened()
             m_TotalSubtitles = files.m_Subtitle.Length
             m_fileName = fileName
             LabelInfo.Text = fileName
             LabelTotalSubtitles.Text = CStr(files.m_Subtitle.Length) & " subtitles"
+            ' Raised once fileName and totalSubtitles describe the new file.
+            RaiseEvent NewFileOpened()
         End If
     End Sub
 
@@ -873,11 +874,11 @@ Partial Public Class InteropCopyThings
     End Sub
 
     Public Sub BeginUpdateCompare()
-        lvSource.BeginUpdate()
+        lvCompare.BeginUpdate()
     End Sub
 
     Public Sub EndUpdatecompare()
-        lvSource.EndUpdate()
+        lvCompare.EndUpdate()
     End Sub
 
     Public Sub BeginUpdateSource()
@@ -1249,7 +1250,7 @@ Partial Public Class InteropCopyThings
 
         sb.Clear()
 
-        Dim count = lViewCompare.Items(0).SubItems.Count
+        Dim count = If(lViewCompare.Items.Count > 0, lViewCompare.Items(0).SubItems.Count, 0)
         For row As Integer = 0 To lViewCompare.Items.Count - 1
             For column As Integer = 1 To lViewCompare.Items(row).SubItems.Count - 1
                 Try
@@ -1277,6 +1278,9 @@ Partial Public Class InteropCopyThings
         Dim rightFile As DiffList_TextFile = Nothing
         leftFile = New DiffList_TextFile(tempFileName)
         rightFile = New DiffList_TextFile(tempFileNameB)
+        ' Both lists now hold their lines, so the temp files are no longer needed.
+        File.Delete(tempFileName)
+        File.Delete(tempFileNameB)
         Try
 
             Dim executionTime As Double = 0
@@ -1503,7 +1507,8 @@ Partial Public Class InteropCopyThings
     Private Sub btnImportCurrentFileTool_Click(sender As Object, e As EventArgs) Handles btnImportCurrentFileTool.Click
         Dim fileTool As String = Path.GetTempFileName()
         ' Only the unique temp name is reused, with a .sptx extension. The .tmp file made by
-        ' GetTempFileName stays, and this method does not create the .sptx file.
+        ' GetTempFileName is removed, and this method does not create the .sptx file.
+        File.Delete(fileTool)
         fileTool = Path.GetDirectoryName(fileTool) + "\" + Path.GetFileNameWithoutExtension(fileTool) + ".sptx"
 
         RaiseEvent ImportCurrentFileRequest(fileTool)

@@ -961,9 +961,9 @@ Module Utils
 
                 Exit For
 
-            ' A CR is included in the deletion, but the LF after it is not.
+            ' The CR and the LF after it are included in the deletion.
             Case 13
-                tb.SelectionLength = incr - CurPos
+                tb.SelectionLength = incr - CurPos + 1
                 If (tb.SelectionLength = 0) Then
                     tb.SelectionLength = 1
                 End If
@@ -971,10 +971,10 @@ Module Utils
                 Exit For
 
             ' The space and any run of spaces after it are deleted with the word. Example: in "one
-            ' two" from 0, the deletion is "one ".
+            ' two" from 0, the deletion is "one ". Spaces that end the text are deleted up to its end.
             Case 32
                 For incr2 = 1 To Len(tb.Text())
-                    If Asc(Mid(tb.Text(), incr + incr2, 1)) <> 32 Then
+                    If Mid(tb.Text(), incr + incr2, 1) <> " " Then
                         tb.SelectionLength = incr + incr2 - CurPos - 1
                         GoTo finished
                     End If
@@ -1024,7 +1024,7 @@ finished:
                     Exit For
 
                 Case 13
-                    tb.SelectionLength = incr - CurPos
+                    tb.SelectionLength = incr - CurPos + 1
                     If (tb.SelectionLength = 0) Then
                         tb.SelectionLength = 1
                     End If
@@ -1033,7 +1033,7 @@ finished:
 
                 Case 32
                     For incr2 = 1 To Len(tb.Text())
-                        If Asc(Mid(tb.Text(), incr + incr2, 1)) <> 32 Then
+                        If Mid(tb.Text(), incr + incr2, 1) <> " " Then
                             tb.SelectionLength = incr + incr2 - CurPos - 1
                             GoTo finished
                         End If

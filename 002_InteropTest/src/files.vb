@@ -493,7 +493,7 @@ Module files
             Case CHARSET_TURKISH
                 Return "Roman"
             Case CHARSET_VIETNAMESE
-                Return 1258
+                Return "Vietnamese"
             Case CHARSET_HEBREW
                 Return "Hebrew"
             Case CHARSET_ARABIC
@@ -597,9 +597,8 @@ Module files
         Dim targetEnc As System.Text.Encoding = System.Text.Encoding.GetEncoding(CharsetToCodepage(encoding))
 
         Dim targetBytes As Byte() = System.Text.Encoding.Convert(System.Text.Encoding.Unicode, targetEnc, sourceBytes)
-        ' CHARSET_WESTERN is passed to GetEncoding directly rather than through CharsetToCodepage,
-        ' so this is code page 0, the system default ANSI code page.
-        targetEnc = System.Text.Encoding.GetEncoding(CHARSET_WESTERN)
+        ' The bytes are read back with code page 1252, the one CharsetTextToUnicode starts from.
+        targetEnc = System.Text.Encoding.GetEncoding(CharsetToCodepage(CHARSET_WESTERN))
 
         Return targetEnc.GetString(targetBytes)
 
@@ -646,9 +645,9 @@ Module files
         iFile = FreeFile()
 
         Try
-            ' Random mode with a record length of Len(EBU), which is 128 bytes, so each FileGet of
-            ' EBU reads one whole text block.
-            FileOpen(iFile, FileName, OpenMode.Random, OpenAccess.Default, OpenShare.Default, Len(EBU))
+            ' Binary mode reads on from where the last FileGet stopped: the 1024-byte header first,
+            ' then one whole 128-byte text block with each FileGet of EBU.
+            FileOpen(iFile, FileName, OpenMode.Binary, OpenAccess.Default, OpenShare.Default)
         Catch ex As Exception
             Return False
         End Try
@@ -690,7 +689,8 @@ NextLoop:
             ' Only a block with EBN &HFF goes on to the timecode and text handling below, and its
             ' Num is appended to the returned text as a decimal number. Blocks with EBN &HFE or
             ' Com = 1 are parsed but not stored. Any other block has its Title added to strTemp2,
-            ' which is placed before the text of the block that completes the subtitle.
+            ' which is placed before the text of the block that completes the subtitle, in the
+            ' same slot of m_Subtitle.
             If EBU.EBN = &HFF Then
                 'This block is an additional subtitle data
                 Subtitle.Append(EBU.Num)
@@ -701,7 +701,6 @@ NextLoop:
             Else
                 'This block is a normal subtitle block
                 strTemp2 = strTemp2 & EBU.Title
-                i += 1
                 GoTo NextLoop
             End If
 
@@ -783,15 +782,14 @@ NextLoop:
 
     ''' <summary>
     ''' Opens the file only to read the header, then closes it. subtitleCharset receives the
-    ''' two-character CCT field, for example "00". Random mode with no record length uses the
-    ''' default length.
+    ''' two-character CCT field, for example "00". Binary mode reads the whole 1024-byte header.
     ''' </summary>
     Private Sub GetEBUHeader(Filename As String, ByRef subtitleCharset As String)
         Dim EBUHeader As New EBU_FILE_HEADER
         Dim iFile As Integer
 
         iFile = FreeFile()
-        FileOpen(iFile, Filename, OpenMode.Random, , , )
+        FileOpen(iFile, Filename, OpenMode.Binary)
 
         FileGet(iFile, EBUHeader)
         FileClose(iFile)
@@ -1040,6 +1038,8 @@ NextLoop:
                                         Case "o" : SubChar = "ŏ"
                                         Case "U" : SubChar = "Ŭ"
                                         Case "u" : SubChar = "ŭ"
+                                        Case Else : SubChar = "˘" 'nothing follows --> display "˘" by itself
+                                            i = i - 1
                                     End Select
                                     i = i + 1
 
@@ -1055,7 +1055,7 @@ NextLoop:
                                         Case "i" : SubChar = "ı"
                                         Case "z" : SubChar = "ż"
                                         Case "Z" : SubChar = "Ż"
-                                        Case Else : SubChar = Chr(255) 'nothing follows --> display "˙" by itself
+                                        Case Else : SubChar = "˙" 'nothing follows --> display "˙" by itself
                                             i = i - 1
                                     End Select
                                     i = i + 1
@@ -1122,7 +1122,7 @@ NextLoop:
                                         Case "O" : SubChar = "Ő"
                                         Case "u" : SubChar = "ű"
                                         Case "U" : SubChar = "Ű"
-                                        Case Else : SubChar = "½" 'nothing follows --> display "˝" by itself
+                                        Case Else : SubChar = "˝" 'nothing follows --> display "˝" by itself
                                             i = i - 1
                                     End Select
                                     i = i + 1
@@ -1389,6 +1389,7 @@ NextLoop:
                                 Case Chr(175) : SubChar = ChrW(ANSICyrillicToUnicode(143))
                                 Case Chr(176) : SubChar = ChrW(ANSICyrillicToUnicode(192))
                                 Case Chr(177) : SubChar = ChrW(ANSICyrillicToUnicode(193))
+                                Case Chr(178) : SubChar = ChrW(ANSICyrillicToUnicode(194))
                                 Case Chr(179) : SubChar = ChrW(ANSICyrillicToUnicode(195))
                                 Case Chr(180) : SubChar = ChrW(ANSICyrillicToUnicode(196))
                                 Case Chr(181) : SubChar = ChrW(ANSICyrillicToUnicode(197))
@@ -1433,6 +1434,7 @@ NextLoop:
                                 Case Chr(220) : SubChar = ChrW(ANSICyrillicToUnicode(236))
                                 Case Chr(221) : SubChar = ChrW(ANSICyrillicToUnicode(237))
                                 Case Chr(222) : SubChar = ChrW(ANSICyrillicToUnicode(238))
+                                Case Chr(223) : SubChar = ChrW(ANSICyrillicToUnicode(239))
                                 Case Chr(224) : SubChar = ChrW(ANSICyrillicToUnicode(240))
                                 Case Chr(225) : SubChar = ChrW(ANSICyrillicToUnicode(241))
                                 Case Chr(226) : SubChar = ChrW(ANSICyrillicToUnicode(242))
@@ -1709,7 +1711,7 @@ NextLoop:
             Case 187 : Return 187
             Case 188 : Return 188
             Case 189 : Return 189
-            Case 190 : Return 910
+            Case 190 : Return 190
             Case 191 : Return 1567
             Case 192 : Return 1729
             Case 193 : Return 1569
@@ -1819,7 +1821,7 @@ NextLoop:
             Case 172 : Return 172
             Case 173 : Return 173
             Case 174 : Return 174
-            Case 175 : Return 165
+            Case 175 : Return 175
             Case 176 : Return 176
             Case 177 : Return 177
             Case 178 : Return 178
