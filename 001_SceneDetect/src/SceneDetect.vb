@@ -348,7 +348,7 @@ Partial Public Class SceneDetect
         cutsPTS.Add(e.Data)
 
         Try
-            If e.Data.ToString.Contains("-> select:1") Then
+            If e.Data.Contains("-> select:1") Then
                 Dim sData As String() = e.Data.Split(New String() {" "}, StringSplitOptions.RemoveEmptyEntries)
                 ' The fourth space-separated part is expected as "n:" followed by the frame
                 ' number. For example, "n:123.000000" loses two characters and its decimals and
@@ -370,7 +370,7 @@ Partial Public Class SceneDetect
 
                     End If
                 End If
-            ElseIf e.Data.ToString.Contains("No more output streams to write to, finishing") Then
+            ElseIf e.Data.Contains("No more output streams to write to, finishing") Then
 
                 ' Indicate that the final frame count has been found, and clean up
                 Me.Invoke(Sub()
@@ -534,17 +534,17 @@ Partial Public Class SceneDetect
         ' Detect progress
         If e.Data.Contains("[Parsed_blackdetect_") AndAlso e.Data.Contains("picture_black_ratio") Then
             Try
-                ' The first field after "]" is expected as "frame:N", so sssData(1) is the frame
+                ' The first field after "]" is expected as "frame:N", so sFrame(1) is the frame
                 ' number shown as progress. Any error here is ignored, including a value above
                 ' pBar.Maximum.
                 Dim sData As String() = e.Data.Split(New Char() {"]"c}, StringSplitOptions.RemoveEmptyEntries)
                 If sData.Length > 0 Then
-                    Dim ssdata As String() = sData(1).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-                    If ssdata.Length > 0 Then
-                        Dim sssData As String() = ssdata(0).Split(New Char() {":"c}, StringSplitOptions.RemoveEmptyEntries)
-                        If sssData.Length > 0 Then
+                    Dim sContents As String() = sData(1).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+                    If sContents.Length > 0 Then
+                        Dim sFrame As String() = sContents(0).Split(New Char() {":"c}, StringSplitOptions.RemoveEmptyEntries)
+                        If sFrame.Length > 0 Then
                             Me.Invoke(Sub()
-                                          pBar.Value = CInt(sssData(1))
+                                          pBar.Value = CInt(sFrame(1))
                                       End Sub)
                         End If
                     End If
@@ -553,7 +553,7 @@ Partial Public Class SceneDetect
             End Try
         End If
 
-        If e.Data.ToString.Contains("No more output streams to write to, finishing") Then
+        If e.Data.Contains("No more output streams to write to, finishing") Then
 
             ' Indicate that the final frame count has been found, and clean up
             Me.Invoke(Sub()
@@ -679,7 +679,7 @@ Partial Public Class SceneDetect
             ' Progress lines look like "size=     512kB time=00:00:03.00 bitrate=...", and the
             ' third part gives "00:00:03.00". The final statistics line starting with "video:"
             ' marks the end. WAVConvertFinished is raised on the log thread, not through Invoke.
-            If e.Data.ToString.StartsWith("size=") Then
+            If e.Data.StartsWith("size=") Then
                 Dim sData = e.Data.Split(New String() {" "}, StringSplitOptions.RemoveEmptyEntries)
                 If sData.Length > 2 Then
                     If sData(2).StartsWith("time") Then
@@ -691,7 +691,7 @@ Partial Public Class SceneDetect
                         End If
                     End If
                 End If
-            ElseIf e.Data.ToString.StartsWith("video:") AndAlso e.Data.ToString.Contains("muxing overhead:") Then
+            ElseIf e.Data.StartsWith("video:") AndAlso e.Data.Contains("muxing overhead:") Then
                 ' conversion has finished; call finished event
                 RaiseEvent WAVConvertFinished(m_WAVFileOut)
             End If
@@ -850,7 +850,7 @@ Partial Public Class SceneDetect
         Try
 
             ' Parsed like the WAV progress lines, but labelled by pass.
-            If e.Data.ToString.StartsWith("size=") Then
+            If e.Data.StartsWith("size=") Then
                 Dim sData = e.Data.Split(New String() {" "}, StringSplitOptions.RemoveEmptyEntries)
                 If sData.Length > 2 Then
                     If sData(2).StartsWith("time") Then
@@ -866,7 +866,7 @@ Partial Public Class SceneDetect
                         End If
                     End If
                 End If
-            ElseIf e.Data.ToString.StartsWith("video:") AndAlso e.Data.ToString.Contains("muxing overhead:") Then
+            ElseIf e.Data.StartsWith("video:") AndAlso e.Data.Contains("muxing overhead:") Then
                 Me.Invoke(Sub()
                               Label1.Visible = False
                               If m_TwoPassRun Then
