@@ -8,7 +8,7 @@ Imports DifferenceEngine
 
 Imports System.Security.Permissions
 
-<ComClass("c5bcfd1b-f4b2-457f-90db-f8d816c381d9", "deb6b9e7-af92-4813-84f8-82475f605a7c", "739a9b91-dbeb-4b75-9f6e-ef40671069a2")> _
+<ComClass(InteropCopyThings.ClassId, InteropCopyThings.InterfaceId, InteropCopyThings.EventsId)> _
 Partial Public Class InteropCopyThings
 
     Private m_Selected() As Integer
@@ -33,8 +33,8 @@ Partial Public Class InteropCopyThings
 #End Region
 
     ''' <summary>
-    ''' These must stay equal to the strings in the ComClass attribute. Changing them gives COM
-    ''' clients a different class and interface.
+    ''' The COM identity of the class and its interfaces, as the ComClass attribute gives it.
+    ''' Changing them gives COM clients a different class and interface.
     ''' </summary>
     Public Const ClassId As String = "c5bcfd1b-f4b2-457f-90db-f8d816c381d9"
     Public Const InterfaceId As String = "deb6b9e7-af92-4813-84f8-82475f605a7c"
@@ -238,15 +238,15 @@ Partial Public Class InteropCopyThings
         Return f
     End Function
     Public Sub DisableToolbarButtons()
-        Dim tooStripItem
-        For Each tooStripItem In ToolStripMain.Items
+        Dim toolStripItem
+        For Each toolStripItem In ToolStripMain.Items
 
-            If tooStripItem.GetType IsNot GetType(ToolStripSeparator) Then
-                Dim itemName = tooStripItem.Name
+            If toolStripItem.GetType IsNot GetType(ToolStripSeparator) Then
+                Dim itemName = toolStripItem.Name
                 If itemName = "btnOpen" Then
                     Continue For
                 End If
-                tooStripItem.Enabled = False
+                toolStripItem.Enabled = False
             End If
         Next
     End Sub
@@ -348,7 +348,7 @@ Partial Public Class InteropCopyThings
 
 #Region "Find routine"
     Private Sub txtFind_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtFind.KeyDown
-        If (e.KeyValue = CInt(Keys.Enter)) Then
+        If (e.KeyValue = Keys.Enter) Then
             If txtFind.Text.Length > 0 Then
                 Find(txtFind.Text)
             End If
@@ -671,8 +671,8 @@ Partial Public Class InteropCopyThings
                 foundPos = 0
 
             End If
-            Me.lvCompare.Items(CInt(differences(foundPos))).Selected = True
-            Me.lvCompare.EnsureVisible(CInt(differences(foundPos)))
+            Me.lvCompare.Items(differences(foundPos)).Selected = True
+            Me.lvCompare.EnsureVisible(differences(foundPos))
             Me.lvCompare.Focus()
         Catch ex As Exception
 
@@ -697,8 +697,8 @@ Partial Public Class InteropCopyThings
                 foundPos = differences.Count - 1
 
             End If
-            Me.lvCompare.Items(CInt(differences(foundPos))).Selected = True
-            Me.lvCompare.EnsureVisible(CInt(differences(foundPos)))
+            Me.lvCompare.Items(differences(foundPos)).Selected = True
+            Me.lvCompare.EnsureVisible(differences(foundPos))
             Me.lvCompare.Focus()
 
         Catch ex As Exception
@@ -712,7 +712,7 @@ Partial Public Class InteropCopyThings
     Private Sub lv_ItemDrag(sender As Object, e As ItemDragEventArgs) Handles lvCompare.ItemDrag
         ' Stores information about the drag, including the data we want
         ' it to carry and which effects are allowed.
-        Dim myData As New DataObject("Text", "InteropCopyFile")
+        Dim myData As New DataObject(DataFormats.Text, "InteropCopyFile")
 
         'using our custom drag data and allow it to have its effect
         lvCompare.DoDragDrop(myData, DragDropEffects.Copy)
@@ -1002,8 +1002,8 @@ Partial Public Class InteropCopyThings
         SelectNone()
 
         If numberOfDifferences > 0 Then
-            lvCompare.TopItem = lvCompare.Items(CInt(differences(0)))
-            lvCompare.Items(CInt(differences(0))).Focused = True
+            lvCompare.TopItem = lvCompare.Items(differences(0))
+            lvCompare.Items(differences(0)).Focused = True
             lvCompare.Focus()
         End If
 
@@ -1058,7 +1058,7 @@ Partial Public Class InteropCopyThings
 
                 For l As Integer = 0 To differences.Count - 1
                     Try
-                        Me.lvCompare.Items(CInt(differences.Item(l))).Selected = True
+                        Me.lvCompare.Items(differences.Item(l)).Selected = True
                     Catch ex As Exception
 
                     End Try
@@ -1283,11 +1283,10 @@ Partial Public Class InteropCopyThings
         File.Delete(tempFileNameB)
         Try
 
-            Dim executionTime As Double = 0
             Dim de As New DiffEngine
             ' The engine compares the two temp files line by line. One line is one list row, so
             ' the spans it reports index rows.
-            executionTime = de.ProcessDiff(leftFile, rightFile, _level)
+            de.ProcessDiff(leftFile, rightFile, _level)
 
             Dim DiffLines As ArrayList = de.DiffReport
 
@@ -1313,7 +1312,7 @@ Partial Public Class InteropCopyThings
         Dim subs As Integer = 1
         differences.Clear()
 
-        Dim lessRed As Color = Color.FromArgb(142, 238, 142)
+        Dim lightGreen As Color = Color.FromArgb(142, 238, 142)
         Dim lightRed As Color = Color.FromArgb(255, 145, 145)
 
         Dim text() As String
@@ -1331,7 +1330,7 @@ Partial Public Class InteropCopyThings
                         Dim lvSourceItem As System.Windows.Forms.ListViewItem = New System.Windows.Forms.ListViewItem(subs.ToString())
                         Dim lvCompareItem As System.Windows.Forms.ListViewItem = New System.Windows.Forms.ListViewItem(subs.ToString())
 
-                        lvSourceItem.BackColor = lessRed
+                        lvSourceItem.BackColor = lightGreen
                         text = CType(source.GetByIndex(dl.SourceIndex + i), DifferenceEngine.TextLine).Line.Split(New [String]() {"||"}, StringSplitOptions.RemoveEmptyEntries)
 
                         lvSourceItem.SubItems.AddRange(text)
@@ -1394,7 +1393,7 @@ Partial Public Class InteropCopyThings
                         Dim lvSourceItem As System.Windows.Forms.ListViewItem = New System.Windows.Forms.ListViewItem(subs.ToString())
                         Dim lvCompareItem As System.Windows.Forms.ListViewItem = New System.Windows.Forms.ListViewItem(subs.ToString())
 
-                        lvSourceItem.BackColor = lessRed
+                        lvSourceItem.BackColor = lightGreen
 
                         text = CType(source.GetByIndex(dl.SourceIndex + i), DifferenceEngine.TextLine).Line.Split(New [String]() {"||"}, StringSplitOptions.RemoveEmptyEntries)
                         lvSourceItem.SubItems.AddRange(text)
