@@ -1250,7 +1250,6 @@ Partial Public Class InteropCopyThings
 
         sb.Clear()
 
-        Dim count = If(lViewCompare.Items.Count > 0, lViewCompare.Items(0).SubItems.Count, 0)
         For row As Integer = 0 To lViewCompare.Items.Count - 1
             For column As Integer = 1 To lViewCompare.Items(row).SubItems.Count - 1
                 Try

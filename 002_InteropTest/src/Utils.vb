@@ -942,10 +942,8 @@ Module Utils
             Exit Sub
         End If
 
-        Dim sxt As String
         Dim incr2, incr As Long
 
-        sxt = tb.Text()
 
         For incr = (CurPos + 1) To Len(tb.Text())
 
@@ -1006,10 +1004,8 @@ finished:
             Exit Sub
         End If
 
-        Dim sxt As String
         Dim incr2, incr As Long
 
-        sxt = tb.Text()
 
         For incr = (CurPos + 1) To Len(tb.Text())
 

@@ -67,15 +67,15 @@ Module files
         <VBFixedString(08)> Dim DFC As String
         Dim DSC As Byte
         <VBFixedString(02)> Dim CCT As String
-        <VBFixedString(02)> Dim lC As String
-        <VBFixedString(32)> Dim opt As String
+        <VBFixedString(02)> Dim LC As String
+        <VBFixedString(32)> Dim OPT As String
         <VBFixedString(32)> Dim OET As String
         <VBFixedString(32)> Dim TPT As String
         <VBFixedString(32)> Dim TET As String
-        <VBFixedString(32)> Dim tn As String
+        <VBFixedString(32)> Dim TN As String
         <VBFixedString(32)> Dim TCD As String
         <VBFixedString(16)> Dim SLR As String
-        <VBFixedString(06)> Dim cd As String
+        <VBFixedString(06)> Dim CD As String
         <VBFixedString(06)> Dim RD As String
         <VBFixedString(02)> Dim RN As String
         <VBFixedString(05)> Dim TNB As String
@@ -234,13 +234,8 @@ Module files
     ''' </summary>
     Public Function FileImportSpotXFile(ByVal FileName As String) As Boolean
 
-        Dim b As Byte
         Dim iFile As Integer
         Dim i As Integer
-        Dim x As Integer
-        Dim Subtitle As String = ""
-        Dim Comment As String = ""
-        Dim strTemp As String
         Dim strTemp2 As String
         Dim strTemp3 As String
 
@@ -351,9 +346,6 @@ Module files
         Dim i As Integer
         Dim j As Integer
         Dim k As Long
-        Dim Subtitle As String = ""
-        Dim Comment As String = ""
-        Dim strTemp As String
         Dim strTemp2 As String
         Dim strTemp3 As String
 
@@ -448,7 +440,6 @@ Module files
     ''' Accepts exactly eight characters and returns "" for any other length.
     ''' </summary>
     Function AddTCSeparators(ByVal szTime As String) As String
-        Dim szRet As String
 
         If szTime.Length <> 8 Then Return ""
 
@@ -615,7 +606,6 @@ Module files
 
         Dim EBU As New EBU_FILE
         Dim EBUHeader As New EBU_FILE_HEADER
-        Dim EBUChar As String = ""
         Dim iFile As Integer
         Dim i As Integer
         Dim Com As Boolean
@@ -626,16 +616,12 @@ Module files
         Dim strTemp3 As String
         Dim Subtitle As System.Text.StringBuilder
         Dim strTemp4 As String
-        Dim strTemp5 As String
-        Dim strTemp6 As String
         Dim Lines(0) As String
         Dim lngLines As Integer
         Dim subLine As String
         Dim x As Integer
 
-        strTemp5 = ""
         strTemp4 = ""
-        strTemp6 = ""
 
         Dim EBUCharset As String = ""
         ' The header is read in a separate open before the main one, because ParseEBU needs
@@ -769,7 +755,6 @@ NextLoop:
 
             'reset variables for next loop
             strTemp2 = ""
-            strTemp5 = ""
             strTemp4 = ""
 
         Next
@@ -811,15 +796,8 @@ NextLoop:
         Dim i As Integer
         Dim Res As String = ""
         Dim Letter As String = ""		'retains current letter from EBU subtitle file
-        Dim Eaccent As String = ""		'retains accent defined with current letter being accessed
         Dim SubChar As String = ""	'retains translated letter for display
-        Dim SubLanguage As Integer 'encoding Integer
-        Dim sLine As String
-        Dim lines() As String
-        Dim strEBU As String
         Dim strTemp As String
-        Dim strReplace As String
-        Dim strLanguage As String
 
         For i = 1 To Len(subtitleText)
 
