@@ -236,8 +236,8 @@ Module files
 
         Dim iFile As Integer
         Dim i As Integer
-        Dim strTemp2 As String
-        Dim strTemp3 As String
+        Dim subtitleText As String
+        Dim commentText As String
 
         'Open file for subtitles
 
@@ -287,8 +287,8 @@ Module files
         ReDim m_Subtitle(SpotHeader.TotalSubtitles - 1)
 
         'Read subtitles
-        strTemp2 = ""
-        strTemp3 = ""
+        subtitleText = ""
+        commentText = ""
 
 
         For i = 0 To SpotHeader.TotalSubtitles - 1
@@ -314,18 +314,18 @@ Module files
             FileCharset = SpotHeader.FileCharSet
 
             'Convert Unicode bytes into text
-            strTemp2 = Text.Encoding.Unicode.GetString(SpotXFile.SubtitleBytes)
+            subtitleText = Text.Encoding.Unicode.GetString(SpotXFile.SubtitleBytes)
             ' Unicode here is UTF-16 little endian, two bytes per character, so bytes 48 00 69 00
             ' give "Hi". SubtitleLen is not consulted; the length comes from the byte array
             ' itself.
-            m_Subtitle(i).Text = strTemp2
-            strTemp2 = ""
+            m_Subtitle(i).Text = subtitleText
+            subtitleText = ""
 
-            strTemp3 = Text.Encoding.Unicode.GetString(SpotXFile.CommentBytes)
+            commentText = Text.Encoding.Unicode.GetString(SpotXFile.CommentBytes)
             ' Comments are only assigned when present, so a subtitle without comments keeps the
             ' Subtitle default.
-            If strTemp3.Length > 0 Then m_Subtitle(i).Comments = strTemp3
-            strTemp3 = ""
+            If commentText.Length > 0 Then m_Subtitle(i).Comments = commentText
+            commentText = ""
 
         Next
 
@@ -346,8 +346,8 @@ Module files
         Dim i As Integer
         Dim j As Integer
         Dim k As Long
-        Dim strTemp2 As String
-        Dim strTemp3 As String
+        Dim subtitleText As String
+        Dim commentText As String
 
         'Open file for subtitles
 
@@ -378,8 +378,8 @@ Module files
         gbTCFrameRate = SpotHeader.FrameRate
         gbDropFrame = SpotHeader.DropFrame
 
-        strTemp2 = ""
-        strTemp3 = ""
+        subtitleText = ""
+        commentText = ""
         ' Erase drops the previous import before the array is sized for this file.
         Erase m_Subtitle
         ReDim m_Subtitle(SpotHeader.TotalSubtitles - 1)
@@ -402,7 +402,7 @@ Module files
             ' current ANSI code page.
             For j = 1 To SpotFile.SubtitleLen
                 FileGet(iFile, b)
-                strTemp2 = strTemp2 & Chr(b)
+                subtitleText = subtitleText & Chr(b)
             Next
 
             FileCharset = SpotHeader.FileCharSet
@@ -410,23 +410,23 @@ Module files
                 ' Italic text is wrapped in "<" and ">", and each CRLF closes and reopens the
                 ' markers so every line carries its own pair: "A" CRLF "B" becomes "<A>" CRLF
                 ' "<B>". This runs before the charset conversion, and the markers are ASCII.
-                strTemp2 = "<" & strTemp2 & ">"
-                strTemp2 = Replace(strTemp2, vbCrLf, ">" & vbCrLf & "<")  'handles italics lost at line breaks problem
+                subtitleText = "<" & subtitleText & ">"
+                subtitleText = Replace(subtitleText, vbCrLf, ">" & vbCrLf & "<")  'handles italics lost at line breaks problem
             End If
             ' CharsetTextToUnicode turns the characters back into bytes with code page 1252, so
             ' the file bytes come back unchanged where Chr used code page 1252 as well.
-            strTemp2 = CharsetTextToUnicode(strTemp2, SpotHeader.FileCharSet)
-            m_Subtitle(i).Text = strTemp2
-            strTemp2 = ""
+            subtitleText = CharsetTextToUnicode(subtitleText, SpotHeader.FileCharSet)
+            m_Subtitle(i).Text = subtitleText
+            subtitleText = ""
 
             ' Comment bytes follow the text bytes and are stored without charset conversion.
             For k = 1 To SpotFile.CommentsLen
                 FileGet(iFile, b)
-                strTemp3 = strTemp3 & Chr(b)
+                commentText = commentText & Chr(b)
             Next
 
-            If strTemp3.Length > 0 Then m_Subtitle(i).Comments = strTemp3
-            strTemp3 = ""
+            If commentText.Length > 0 Then m_Subtitle(i).Comments = commentText
+            commentText = ""
 
         Next
 
@@ -612,16 +612,16 @@ Module files
         Dim TotalSubs As Integer
         Dim TimeIn As String
         Dim TimeOut As String
-        Dim strTemp2 As String
-        Dim strTemp3 As String
+        Dim precedingText As String
+        Dim fullText As String
         Dim Subtitle As System.Text.StringBuilder
-        Dim strTemp4 As String
+        Dim commentText As String
         Dim Lines(0) As String
         Dim lngLines As Integer
         Dim subLine As String
         Dim x As Integer
 
-        strTemp4 = ""
+        commentText = ""
 
         Dim EBUCharset As String = ""
         ' The header is read in a separate open before the main one, because ParseEBU needs
@@ -674,19 +674,19 @@ NextLoop:
 
             ' Only a block with EBN &HFF goes on to the timecode and text handling below, and its
             ' Num is appended to the returned text as a decimal number. Blocks with EBN &HFE or
-            ' Com = 1 are parsed but not stored. Any other block has its Title added to strTemp2,
-            ' which is placed before the text of the block that completes the subtitle, in the
-            ' same slot of m_Subtitle.
+            ' Com = 1 are parsed but not stored. Any other block has its Title added to
+            ' precedingText, which is placed before the text of the block that completes the
+            ' subtitle, in the same slot of m_Subtitle.
             If EBU.EBN = &HFF Then
                 'This block is an additional subtitle data
                 Subtitle.Append(EBU.Num)
             ElseIf EBU.EBN = &HFE Or EBU.Com = 1 Then
                 'Comment or Unknown Use block
-                strTemp4 = ParseEBU(EBU.Title, EBUCharset)
+                commentText = ParseEBU(EBU.Title, EBUCharset)
                 GoTo NextLoop
             Else
                 'This block is a normal subtitle block
-                strTemp2 = strTemp2 & EBU.Title
+                precedingText = precedingText & EBU.Title
                 GoTo NextLoop
             End If
 
@@ -712,10 +712,10 @@ NextLoop:
 
             ' Text from earlier blocks of the same subtitle comes first, then this block's 112
             ' bytes.
-            strTemp3 = strTemp2 & EBU.Title
+            fullText = precedingText & EBU.Title
             'A portion of the subtitle text is embedded in byte 138, parse the text to replace embedded bytes with proper characters
             'We first identify the position of this byte in the subtitle
-            strTemp3 = Replace(strTemp3, Chr(138) & Chr(138), Chr(138))
+            fullText = Replace(fullText, Chr(138) & Chr(138), Chr(138))
             ' Justification code: 0 and 1 become left, 2 centre and 3 right; any other value falls
             ' back to centre.
             Select Case EBU.Just
@@ -731,7 +731,7 @@ NextLoop:
             ' Pairs of 0x8A were collapsed to one just above, so splitting here does not produce
             ' an empty line for a double break. Lines is filled from index 1, and index 0 is not
             ' used.
-            lngLines = ParseString(Lines, strTemp3, Chr(138))
+            lngLines = ParseString(Lines, fullText, Chr(138))
             subLine = ""
 
             ' Lines are joined with CRLF and none after the last, so two lines "A" and "B" give
@@ -754,8 +754,8 @@ NextLoop:
 
 
             'reset variables for next loop
-            strTemp2 = ""
-            strTemp4 = ""
+            precedingText = ""
+            commentText = ""
 
         Next
 
@@ -797,7 +797,7 @@ NextLoop:
         Dim Res As String = ""
         Dim Letter As String = ""		'retains current letter from EBU subtitle file
         Dim SubChar As String = ""	'retains translated letter for display
-        Dim strTemp As String
+        Dim nextLetter As String
 
         For i = 1 To Len(subtitleText)
 
@@ -1170,8 +1170,8 @@ NextLoop:
                                 ' 162 and yields code point 902, "Ά". The base character is always
                                 ' consumed by the increment below.
                                 Case "'", Chr(180)
-                                    strTemp = Mid(subtitleText, i + 1, 1)
-                                    Select Case Asc(strTemp)
+                                    nextLetter = Mid(subtitleText, i + 1, 1)
+                                    Select Case Asc(nextLetter)
                                         Case 193 : SubChar = ChrW(ANSIGreekToUnicode(162))
                                         Case 197 : SubChar = ChrW(ANSIGreekToUnicode(184))
                                         Case 199 : SubChar = ChrW(ANSIGreekToUnicode(185))
@@ -1194,8 +1194,8 @@ NextLoop:
                                 ' the precomposed letter. Both the plain byte and the
                                 ' already-marked byte of each letter are accepted.
                                 Case Chr(168) 'diaeresis, umlaut
-                                    strTemp = Mid(subtitleText, i + 1, 1)
-                                    Select Case Asc(strTemp)
+                                    nextLetter = Mid(subtitleText, i + 1, 1)
+                                    Select Case Asc(nextLetter)
                                         Case 201, 218 : SubChar = ChrW(ANSIGreekToUnicode(218)) 'Bytes D9 + DA
                                         Case 233, 250 : SubChar = ChrW(ANSIGreekToUnicode(250)) 'ϊ  Bytes E9 + FA
                                         Case 213, 219 : SubChar = ChrW(ANSIGreekToUnicode(219)) 'Ϋ  Bytes D5 + DB
@@ -1205,8 +1205,8 @@ NextLoop:
                                     i = i + 1
 
 
-                                Case Chr(181) : strTemp = Mid(subtitleText, i + 1, 1)
-                                    Select Case Asc(strTemp)
+                                Case Chr(181) : nextLetter = Mid(subtitleText, i + 1, 1)
+                                    Select Case Asc(nextLetter)
                                         Case 192, 233 : SubChar = ChrW(ANSIGreekToUnicode(192))
                                         Case 224, 245 : SubChar = ChrW(ANSIGreekToUnicode(224))
                                     End Select
