@@ -1,20 +1,8 @@
 ''' <summary>
 ''' Writes Spot files in the layout the control reads: a header, then one record a subtitle, written
-''' with FilePut of the control's own record structures.
+''' with FilePut of the control's own header and record structures.
 ''' </summary>
 Friend Module SpotFiles
-
-    Private Structure Header
-        Dim HeaderLen As Integer
-        Dim VersionNumber As Integer
-        Dim FileCharSet As Integer
-        Dim FileLanguage As Integer
-        Dim FrameRate As Integer
-        Dim DropFrame As Boolean
-        Dim TotalSubtitles As Integer
-        Dim LastEditedTitle As Integer
-        <VBFixedString(128)> Dim Reserved As String
-    End Structure
 
     ''' <summary>
     ''' One subtitle: cues as eight digits, text with CRLF line breaks.
@@ -44,7 +32,7 @@ Friend Module SpotFiles
     Friend Function Write(ByVal fileName As String, ByVal entries As Entry(), Optional ByVal codePage As Integer = -1, Optional ByVal charset As Integer = 0, Optional ByVal count As Integer = -1, Optional ByVal frameRate As Integer = 25, Optional ByVal dropFrame As Boolean = False, Optional ByVal version As Integer = 7) As String
         Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), fileName)
         IO.File.Delete(path)
-        Dim h As New Header With {.VersionNumber = version, .FileCharSet = charset, .FrameRate = frameRate, .DropFrame = dropFrame,
+        Dim h As New InteropTest.files.SPOTFILEHEADER With {.VersionNumber = version, .FileCharSet = charset, .FrameRate = frameRate, .DropFrame = dropFrame,
                                   .TotalSubtitles = If(count < 0, entries.Length, count), .Reserved = ""}
         h.HeaderLen = Len(h)
         Dim f As Integer = FreeFile()

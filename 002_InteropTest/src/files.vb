@@ -1,7 +1,7 @@
 Module files
 
     'Spot File Types
-    Private Structure SPOTFILEHEADER
+    Friend Structure SPOTFILEHEADER
         ''' <summary>
         ''' Read with FileGet in binary mode, so field order and sizes are the file layout: each
         ''' Integer is 4 bytes, the Boolean 2 bytes and Reserved 128 bytes. HeaderLen in the file
